@@ -6,6 +6,13 @@ Module modDefine
     Public Const STR_GUI_VERSION As String = "1.00"
     Public Const STR_EMBEDDED_PACKAGE_VERSION As String = "1.10"
     Public Const STR_DATE As String = "200909A"
+    '----------------------------------
+    '--- Boolean Define 
+    Public Const TRUE_ As Boolean = True
+    Public Const FALSE_ As Boolean = False
+    '----------------------------------
+    '--- Byte Split Define 
+    Public Const BYTE_256 As Integer = 256
     '-------------------------------------------------------------------
     '--- for Writer GUI 
     Public Const STR_BC_DWX1_MAIN_CPU As String = "GALDALIA-DWX1_CPU"
