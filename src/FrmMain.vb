@@ -48,7 +48,9 @@ Public Class FrmMain
         Tl_Apl_Version_Job()
     End Sub
     Private Sub FrmMain_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
-        Btn_Exit_Job()
+        ' Ends here instead of calling Btn_Exit_Job, whose FrmMain would be a new default instance
+        ' while this one is being disposed.
+        End
     End Sub
     Private Sub FrmMain_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' IsSingleInstance is false in the application settings, so this check is what stops a
