@@ -1,0 +1,67 @@
+''' <summary>
+''' Runs all form work on one thread that owns the program's default FrmMain and its message loop,
+''' closes each message box that a job shows and hands back their texts. The device stand-in runs
+''' in this process on 127.0.0.1.
+''' </summary>
+Friend Module Ui
+    Public ReadOnly MainForm As FrmMain = StartForm()
+    Public ReadOnly Device As DeviceStandIn.DeviceStandIn = StartDevice()
+
+    Private Function StartForm() As FrmMain
+        Dim shown As New ManualResetEvent(False)
+        Dim created As FrmMain = Nothing
+        Dim t As New Thread(Sub()
+                                created = BC_DWX1_Updater_for_User.My.MyProject.Forms.FrmMain
+                                AddHandler created.Shown, Sub() shown.Set()
+                                Application.Run(created)
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.IsBackground = True
+        t.Start()
+        shown.WaitOne()
+        Return created
+    End Function
+
+    Private Function StartDevice() As DeviceStandIn.DeviceStandIn
+        Dim device As New DeviceStandIn.DeviceStandIn(Net.IPAddress.Loopback, IO.Path.GetTempFileName() & ".flash", "1.10", "20090901")
+        device.Start()
+        Return device
+    End Function
+
+    ''' <summary>
+    ''' Runs work on the form's thread with ip in IP Address, puts the address back, and returns
+    ''' the texts of the message boxes shown meanwhile, in order.
+    ''' </summary>
+    Public Function Run(ByVal ip As String, ByVal work As Action) As List(Of String)
+        Dim messages As New List(Of String)
+        MainForm.Invoke(Sub()
+                        Dim before As String = MainForm.MaskedTxtIp.Text
+                        Dim closer As New Windows.Forms.Timer With {.Interval = 100}
+                        AddHandler closer.Tick, Sub() CloseMessageBoxes(messages)
+                        closer.Start()
+                        Try
+                            If ip IsNot Nothing Then MainForm.MaskedTxtIp.Text = ip
+                            work()
+                        Finally
+                            closer.Dispose()
+                            MainForm.MaskedTxtIp.Text = before
+                        End Try
+                    End Sub)
+        Return messages
+    End Function
+
+    Private Sub CloseMessageBoxes(ByVal messages As List(Of String))
+        For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
+            Dim text As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If text IsNot Nothing Then
+                messages.Add(CStr(text.GetValue(box)))
+                box.Close()
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Raises a protected On... event method of a control, as Windows Forms would.</summary>
+    Public Sub Raise(ByVal target As Control, ByVal method As String, ByVal e As EventArgs)
+        target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {e})
+    End Sub
+End Module
