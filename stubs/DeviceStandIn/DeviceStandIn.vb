@@ -64,12 +64,6 @@ Public Class DeviceStandIn
         Run(AddressOf ServeUdp)
     End Sub
 
-    Public Sub [Stop]()
-        bootListener.Stop()
-        aplListener.Stop()
-        udp.Close()
-    End Sub
-
     Private Function Listen(ByVal port As Integer) As TcpListener
         Dim listener As New TcpListener(address, port)
         listener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
@@ -96,21 +90,15 @@ Public Class DeviceStandIn
     ''' </summary>
     Private Sub Serve(ByVal listener As TcpListener, ByVal reply As Func(Of Stream, Byte()))
         Do
-            Dim client As TcpClient
-            Try
-                client = listener.AcceptTcpClient()
-            Catch ex As Exception
-                Exit Sub
-            End Try
-            Using client
+            Using client As TcpClient = listener.AcceptTcpClient()
                 Try
                     Dim stream As NetworkStream = client.GetStream()
                     Do
                         Dim frame() As Byte = reply(stream)
                         stream.Write(frame, 0, frame.Length)
                     Loop
-                Catch ex As EndOfStreamException
                 Catch ex As IOException
+                    ' The client closed the connection (EndOfStreamException is an IOException).
                 End Try
             End Using
         Loop
@@ -244,12 +232,7 @@ Public Class DeviceStandIn
     Private Sub ServeUdp()
         Do
             Dim sender As New IPEndPoint(IPAddress.Any, 0)
-            Dim request() As Byte
-            Try
-                request = udp.Receive(sender)
-            Catch ex As Exception
-                Exit Sub
-            End Try
+            Dim request() As Byte = udp.Receive(sender)
             If request.Length < 7 Then Continue Do
             Dim reply() As Byte
             If request(4) = &HB Then
