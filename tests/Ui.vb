@@ -10,15 +10,22 @@ Friend Module Ui
     Private Function StartForm() As FrmMain
         Dim shown As New ManualResetEvent(False)
         Dim created As FrmMain = Nothing
+        Dim failure As Exception = Nothing
         Dim t As New Thread(Sub()
-                                created = BC_DWX1_Updater_for_User.My.MyProject.Forms.FrmMain
-                                AddHandler created.Shown, Sub() shown.Set()
-                                Application.Run(created)
+                                Try
+                                    created = BC_DWX1_Updater_for_User.My.MyProject.Forms.FrmMain
+                                    AddHandler created.Shown, Sub() shown.Set()
+                                    Application.Run(created)
+                                Catch ex As Exception
+                                    failure = ex
+                                    shown.Set()
+                                End Try
                             End Sub)
         t.SetApartmentState(ApartmentState.STA)
         t.IsBackground = True
         t.Start()
         shown.WaitOne()
+        If failure IsNot Nothing Then Throw New InvalidOperationException("The form's thread failed", failure)
         Return created
     End Function
 
