@@ -1,10 +1,22 @@
 ''' <summary>The bundled image and the paging rule that Write rests on.</summary>
 Public Class ImageTests
 
+    ''' <summary>
+    ''' Reads the bundled image on the form's thread, where Update_MainCPU reads it: ReadResource pumps
+    ''' that thread's messages.
+    ''' </summary>
+    Private Shared Function ReadImage(ByVal type As Integer, ByRef lines() As String) As Boolean
+        Dim read As Boolean
+        Dim result() As String = lines
+        Ui.Run(Nothing, Sub() read = ReadResource(type, result))
+        lines = result
+        Return read
+    End Function
+
     ''' <summary>The pages that Update_MainCPU makes from the bundled image.</summary>
     Friend Shared Function MakePages() As T_DATA()
         Dim lines() As String = Nothing
-        Assert.True(ReadResource(0, lines))
+        Assert.True(ReadImage(0, lines))
         Dim pages(0) As T_DATA
         ReDim pages(0).data(1023)
         Dim args() As Object = {lines, pages}
@@ -17,12 +29,12 @@ Public Class ImageTests
     <Fact>
     Public Sub ReadResource_gives_one_record_a_line()
         Dim lines() As String = Nothing
-        Assert.True(ReadResource(0, lines))
+        Assert.True(ReadImage(0, lines))
         Assert.Equal(134, lines.Length)
         Assert.Equal(":020000040002F8", lines(0))
         Assert.Equal(":10000000000102030405060708090A0B0C0D0E0F78", lines(1))
         Assert.Equal(":00000001FF", lines(133))
-        Assert.False(ReadResource(1, lines))
+        Assert.False(ReadImage(1, lines))
     End Sub
 
     <Fact>

@@ -30,7 +30,7 @@ Friend Module Ui
     End Function
 
     Private Function StartDevice() As DeviceStandIn.DeviceStandIn
-        Dim device As New DeviceStandIn.DeviceStandIn(Net.IPAddress.Loopback, IO.Path.GetTempFileName() & ".flash", "1.10", "20090901")
+        Dim device As New DeviceStandIn.DeviceStandIn(Net.IPAddress.Loopback, IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()), "1.10", "20090901")
         device.Start()
         Return device
     End Function
