@@ -36,6 +36,7 @@ Module modEthernet_Anki
             objTcpClient_Anki.Connect(destIPaddress, port)
         Catch ex As Exception
             MsgBox(ex.Message)
+            objTcpClient_Anki.Close()
             GoTo Err
         End Try
 
@@ -80,18 +81,27 @@ Err:
                 With objNetStream_Anki
                     .Write(sndData, 0, sndSize)
 
+                    Call ClrTimWait()
                     Do
-                        ' Reads only while DataAvailable is true, so the loop keeps polling until
-                        ' a whole frame has arrived or an exception ends it.
+                        ' Reads only while DataAvailable is true, so the loop keeps polling, and
+                        ' pumping the form's messages, until a whole frame has arrived, an exception
+                        ' ends it or TCP_RCV_TIMEOUT has passed (timWait counts seconds).
+                        Call My.Application.DoEvents()
+                        If GetTimWait() >= TCP_RCV_TIMEOUT \ 1000 Then
+                            GoTo Err
+                        End If
                         If .DataAvailable Then
                             Select Case state
                                 Case 0
-                                    rcvSize = .Read(pRcvData, 0, GET_RCV_SIZE_APL)
-                                    If (rcvSize = GET_RCV_SIZE_APL) Then
+                                    ' A header split across segments is gathered over several reads.
+                                    rcvSize = .Read(pRcvData, rcvTotalSize, GET_RCV_SIZE_APL - rcvTotalSize)
+                                    rcvTotalSize = rcvTotalSize + rcvSize
+                                    If (rcvTotalSize = GET_RCV_SIZE_APL) Then
                                         readSize = pRcvData(5) * &H100 + pRcvData(6) + 2
                                         If (GET_RCV_SIZE_APL + readSize > pRcvData.Length) Then
                                             GoTo Err
                                         End If
+                                        rcvTotalSize = 0
                                         state = 1
                                     End If
 
@@ -119,8 +129,8 @@ Err:
 
     ''' <summary>
     ''' The reply is not returned through pRcvData or pRcvSize: it arrives later in receivecallback,
-    ''' and the caller must wait for UdpRcvState to return to 0. Each call replaces S with a new
-    ''' UdpClient.
+    ''' and the caller must wait for UdpRcvState to return to 0. Each call closes the previous
+    ''' UdpClient and replaces S with a new one.
     ''' </summary>
     Public Function UdpSendPacketUnicast_APL(ByVal sndData() As Byte, ByVal sndSize As Integer, _
     ByRef pRcvData() As Byte, ByRef pRcvSize As Integer) As Boolean
@@ -129,6 +139,7 @@ Err:
         Dim destIPaddress As IPAddress
         Dim port As Integer
 
+        If S IsNot Nothing AndAlso S.u IsNot Nothing Then S.u.Close()
         S = New UDPState()
         port = DEST_PORT_FOR_UDP
         address = TrimStrIp(FrmMain.MaskedTxtIp.Text)
@@ -173,7 +184,7 @@ Err:
 
     ''' <summary>
     ''' Runs on a thread-pool thread, not the UI thread. EndReceive stores the sender into e.
-    ''' Exceptions here are not caught.
+    ''' A failed receive leaves UdpRcvState at 1, so the waiter gives up at its timeout.
     ''' </summary>
     Private Sub receivecallback(ByVal AR As System.IAsyncResult)
         Dim rcvData() As Byte
@@ -182,9 +193,14 @@ Err:
         Dim destIPAddress As IPAddress
         Dim index As Integer
 
-        rcvData = u.EndReceive(AR, e)
+        Try
+            rcvData = u.EndReceive(AR, e)
+        Catch ex As Exception
+            ' For example a port-unreachable reply to the send, or the client closed by the next send.
+            Exit Sub
+        End Try
         destIPAddress = e.Address
-        UdpRcvSize = 1280 + rcvData(6) + 2 + 7
+        UdpRcvSize = rcvData(5) * &H100 + rcvData(6) + 2 + 7
         ' UdpRcvData must hold at least as many bytes as the datagram.
         For index = 0 To UBound(rcvData)
             UdpRcvData(index) = rcvData(index)

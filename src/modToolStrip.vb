@@ -17,8 +17,8 @@ Module modToolStrip
 
     ''' <summary>
     ''' Reads the version and the date code from the main CPU: UDP connect request, TCP connect, two
-    ''' TCP reads, then TCP disconnect. Controls are unlocked on both the success path and the error
-    ''' path.
+    ''' TCP reads, then TCP disconnect, also when a read fails. Controls are unlocked on both the
+    ''' success path and the error path.
     ''' </summary>
     Public Sub Tl_Apl_Version_Job()
         'Apl Version --> Attach or Execute
@@ -72,6 +72,7 @@ Module modToolStrip
         If CmdTcpSystemVersion(0, pDateSysVer) = False Then
             '通信エラー:CmdTcpSystemVersion
             tmpRet = 140
+            DisconnectTarget_APL()
             GoTo ERR_SUB
         End If
 
@@ -79,6 +80,7 @@ Module modToolStrip
         If CmdTcpMainCpuDetailVersion(0, pDateMainCpuDetailVer) = False Then
             '通信エラー:CmdTcpMainCpuDetailVersion
             tmpRet = 140
+            DisconnectTarget_APL()
             GoTo ERR_SUB
         End If
 

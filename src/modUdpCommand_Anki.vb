@@ -25,7 +25,7 @@ Module modUdpCommand_Anki
 
     ''' <summary>
     ''' Sends the request and waits for UdpRcvState to return to idle with ACK in byte 3. It then
-    ''' copies reply bytes from index 7 onward, as many as pDataDetail holds.
+    ''' copies reply bytes from index 7 onward, as many as pDataDetail holds; any other reply fails.
     ''' </summary>
     Public Function CmdUdpConnectionRequest(ByVal rw As Byte, ByRef pDataDetail() As Byte) As Boolean
         Const cmdSize = 11
@@ -83,6 +83,9 @@ ReceiveWait:
                         ret = True
                         GoTo EXIT_SUB
                     End If
+                    ' A reply without ACK, such as a NAK, ends the request.
+                    ret = False
+                    GoTo EXIT_SUB
             End Select
 
             GoTo ReceiveWait
