@@ -10,8 +10,8 @@ Module modEthernet
     Private Const GET_RCV_SIZE As Integer = 4
 
     ''' <summary>
-    ''' Pings with a 500 ms timeout before each TCP connect to port 50006, and replaces the
-    ''' TcpClient field on every call. An exception from Ping or Connect ends at once without retry.
+    ''' Pings with a 500 ms timeout before each TCP connect to port 50006, and closes and replaces
+    ''' the TcpClient field on every call. An exception from Ping or Connect ends at once without retry.
     ''' </summary>
     Public Function ConnectTarget() As Boolean
         Dim index As Integer
@@ -28,6 +28,7 @@ Module modEthernet
         destIPaddress = System.Net.IPAddress.Parse(address)
         port = 50006
 
+        If objTcpClient IsNot Nothing Then objTcpClient.Close()
         objTcpClient = New TcpClient
         Do
             ' Keeps the form responsive during retries and waits.
@@ -117,8 +118,10 @@ Err:
 
                         Select Case state
                             Case 0
-                                rcvSize = .Read(pRcvData, 0, GET_RCV_SIZE)
-                                If (rcvSize = GET_RCV_SIZE) Then
+                                ' A header split across segments is gathered over several reads.
+                                rcvSize = .Read(pRcvData, rcvTotalSize, GET_RCV_SIZE - rcvTotalSize)
+                                rcvTotalSize = rcvTotalSize + rcvSize
+                                If (rcvTotalSize = GET_RCV_SIZE) Then
                                     readSize = pRcvData(2) * &H100 + pRcvData(3)
                                     ' Rejects a reply larger than the caller's buffer before
                                     ' reading its body; a 1281-byte buffer accepts a length field
@@ -126,6 +129,7 @@ Err:
                                     If (GET_RCV_SIZE + readSize > pRcvData.Length) Then
                                         GoTo Err
                                     End If
+                                    rcvTotalSize = 0
                                     state = 1
                                 End If
 
@@ -138,6 +142,9 @@ Err:
                                     Exit Do
                                 End If
                         End Select
+                        ' Read gives 0 only once the peer has closed the connection, so no more
+                        ' bytes will come.
+                        If rcvSize = 0 Then GoTo Err
 
                   Loop
 
