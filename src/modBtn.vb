@@ -11,7 +11,8 @@ Module modBtn
     ''' restores them.
     ''' </summary>
     Public Sub Btn_Update_Job()
-        Dim intMsgBoxNum As Integer
+        ' A runtime error that jumps to Err before a step sets the number shows the update error.
+        Dim intMsgBoxNum As Integer = MSG_ERR_UPDATE
         On Error GoTo Err
         '-------------------------------------
         '--- Initaialize

@@ -107,6 +107,10 @@ ERR_SUB:
 
         'HEX--EXE情報からデータ作成
         ReDim data(1023)
+        ' Bytes of the first page that no record fills keep the erased value, as on later pages.
+        For k = 0 To UBound(data)
+            data(k) = &HFFS
+        Next
 
         maxWritable = UBound(ptData(ptData.Length - 1).data)
 
