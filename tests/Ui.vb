@@ -41,19 +41,23 @@ Friend Module Ui
     ''' </summary>
     Public Function Run(ByVal ip As String, ByVal work As Action) As List(Of String)
         Dim messages As New List(Of String)
-        MainForm.Invoke(Sub()
-                        Dim before As String = MainForm.MaskedTxtIp.Text
-                        Dim closer As New Windows.Forms.Timer With {.Interval = 100}
-                        AddHandler closer.Tick, Sub() CloseMessageBoxes(messages)
-                        closer.Start()
-                        Try
-                            If ip IsNot Nothing Then MainForm.MaskedTxtIp.Text = ip
-                            work()
-                        Finally
-                            closer.Dispose()
-                            MainForm.MaskedTxtIp.Text = before
-                        End Try
-                    End Sub)
+        Dim job As Action = Sub()
+                                Dim before As String = MainForm.MaskedTxtIp.Text
+                                Dim closer As New Windows.Forms.Timer With {.Interval = 100}
+                                AddHandler closer.Tick, Sub() CloseMessageBoxes(messages)
+                                closer.Start()
+                                Try
+                                    If ip IsNot Nothing Then MainForm.MaskedTxtIp.Text = ip
+                                    work()
+                                Finally
+                                    closer.Dispose()
+                                    MainForm.MaskedTxtIp.Text = before
+                                End Try
+                            End Sub
+        Dim done As IAsyncResult = MainForm.BeginInvoke(job)
+        ' A job that never ends fails its test instead of holding up the run.
+        If Not done.AsyncWaitHandle.WaitOne(TimeSpan.FromMinutes(1)) Then Throw New TimeoutException("The job did not end")
+        MainForm.EndInvoke(done)
         Return messages
     End Function
 
