@@ -33,12 +33,15 @@ Public Class DeviceTests
         AssertUsable()
     End Sub
 
-    <Fact>
-    Public Sub Write_with_no_device_shows_message_140()
-        Dim messages = Ui.Run("127.000.000.002", Sub() MainForm.BtnWrite.PerformClick())
+    Private Shared Sub AssertMessage140(ByVal messages As List(Of String))
         Assert.Single(messages)
         Assert.StartsWith("Please identify connection", messages(0))
         AssertUsable()
+    End Sub
+
+    <Fact>
+    Public Sub Write_with_no_device_shows_message_140()
+        AssertMessage140(Ui.Run("127.000.000.002", Sub() MainForm.BtnWrite.PerformClick()))
     End Sub
 
     <Fact>
@@ -85,12 +88,6 @@ Public Class DeviceTests
         t.Start()
         Return udp
     End Function
-
-    Private Shared Sub AssertMessage140(ByVal messages As List(Of String))
-        Assert.Single(messages)
-        Assert.StartsWith("Please identify connection", messages(0))
-        AssertUsable()
-    End Sub
 
     <Fact>
     Public Sub Apl_Version_ends_when_the_connection_request_is_refused()
