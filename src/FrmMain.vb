@@ -26,7 +26,7 @@ Public Class FrmMain
             Case 1
                 ' Cleared first, so one Ctrl press gives at most one message.
                 keyState = 0
-                SubMsg(10)
+                SubMsg(MSG_GUI_DETAIL_VERSION)
             Case Else
         End Select
     End Sub
@@ -38,7 +38,7 @@ Public Class FrmMain
         Btn_Exit_Job()
     End Sub
     Private Sub GUIVersionToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GUIVersionToolStripMenuItem.Click
-        SubMsg(0)
+        SubMsg(MSG_GUI_VERSION)
     End Sub
     Private Sub TimWait_Tick(sender As Object, e As EventArgs) Handles TimWait.Tick
         ' The designer enables this timer at 1000 ms, so this runs about once a second.

@@ -20,20 +20,19 @@ Module modBtn
         Call ControlEnabledToolStripMenu(TRUE_, FALSE_)
 
         Call FrmMain.LblIp.Focus()
-        ' An invalid address stops here before any network access; 128 is the value of
-        ' MSG_ERR_IPADDRESS.
+        ' An invalid address stops here before any network access.
         If CheckIPAddress(FrmMain.MaskedTxtIp.Text) = True Then
             ' Stored back zero-filled; ConnectTarget later reads this text through TrimStrIp.
             FrmMain.MaskedTxtIp.Text = ZeroFillStrIp(FrmMain.MaskedTxtIp.Text)
         Else
-            intMsgBoxNum = 128
+            intMsgBoxNum = MSG_ERR_IPADDRESS
             GoTo Err
         End If
         Call ControlVisibleBtn(FALSE_, FALSE_)
 
         '-------------------------------------------------------
         '--- TCP Connect and upadte
-        Call PutProgressBarMsg("Now TCP connecting ...")
+        Call PutProgressBarMsg(UPDATE_MSG_TCP_CONECT)
         Call ControlBarStyleProgressBar(STYLE_MARQUEE)
         Call ControlVisibleProgressBar(TRUE_)
 

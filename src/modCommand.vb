@@ -32,12 +32,12 @@ Module modCommand
         ' plus target, command and sector, giving a length field of 3.
         sndSize = UBound(sndData)
 
-        sndData(0) = &H1
+        sndData(0) = PACKET_KIND
         sndData(1) = seqNo
         sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
         sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = &H5
-        sndData((0 + 5)) = &H0
+        sndData((0 + 4)) = TARGET_MAIN_CPU
+        sndData((0 + 5)) = CMD_MAIN_CPU_FLASH_SECTOR_ERASE
         sndData((0 + 6)) = sectorArea
 
         If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
@@ -66,12 +66,12 @@ Err:
         data_size = (tWriteData.size + 10)
         ReDim sndData(data_size)
 
-        sndData(0) = &H1
+        sndData(0) = PACKET_KIND
         sndData(1) = seqNo
         sndData((0 + 2)) = CByte(((data_size - 4) \ &H100))
         sndData((0 + 3)) = CByte(((data_size - 4) Mod &H100))
-        sndData((0 + 4)) = &H5
-        sndData((0 + 5)) = &H1
+        sndData((0 + 4)) = TARGET_MAIN_CPU
+        sndData((0 + 5)) = CMD_MAIN_CPU_FLASH_PAGE_WRITE
         ' Address goes out big-endian in 4 bytes: &H20000 becomes 00 02 00 00. An address of
         ' &H100000000 or more overflows CByte and the call returns False.
         sndData((0 + 6)) = CByte((page_addr \ &H1000000))
@@ -106,12 +106,12 @@ Err:
         page_addr = ptReadeData.address
         sndSize = UBound(sndData)
 
-        sndData(0) = &H1
+        sndData(0) = PACKET_KIND
         sndData(1) = seqNo
         sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
         sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = &H5
-        sndData((0 + 5)) = &H2
+        sndData((0 + 4)) = TARGET_MAIN_CPU
+        sndData((0 + 5)) = CMD_MAIN_CPU_FLASH_PAGE_READ
         sndData((0 + 6)) = CByte((page_addr \ &H1000000))
         page_addr = (page_addr Mod &H1000000)
         sndData((0 + 7)) = CByte((page_addr \ &H10000))
@@ -145,12 +145,12 @@ Err:
         On Error GoTo Err
         sndSize = UBound(sndData)
 
-        sndData(0) = &H1
+        sndData(0) = PACKET_KIND
         sndData(1) = seqNo
         sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
         sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = &H5
-        sndData((0 + 5)) = &H5
+        sndData((0 + 4)) = TARGET_MAIN_CPU
+        sndData((0 + 5)) = CMD_MAIN_CPU_REBOOT_REQUEST
 
         If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
             seqNo = incSeqNo(seqNo)
@@ -169,12 +169,12 @@ Err:
         On Error GoTo Err
         sndSize = UBound(sndData)
 
-        sndData(0) = &H1
+        sndData(0) = PACKET_KIND
         sndData(1) = seqNo
         sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
         sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = &H5
-        sndData((0 + 5)) = &H6
+        sndData((0 + 4)) = TARGET_MAIN_CPU
+        sndData((0 + 5)) = CMD_MAIN_CPU_ENTER_SELF_PROGRAM
 
         If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
             seqNo = incSeqNo(seqNo)

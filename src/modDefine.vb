@@ -23,9 +23,6 @@ Module modDefine
     Public Const MSG_COMPLETE As Integer = 1
     Public Const MSG_APL_VERSION As Integer = 5
     Public Const MSG_GUI_DETAIL_VERSION = 10
-    ''' <summary>
-    ''' Btn_Update_Job uses the literal 128 for this message, so the two must stay equal.
-    ''' </summary>
     Public Const MSG_ERR_IPADDRESS As Integer = 128
     Public Const MSG_ERR_TARGET As Integer = 140
     Public Const MSG_ERR_UPDATE As Integer = 141
@@ -45,10 +42,6 @@ Module modDefine
     Public Const PACKET_KIND As Byte = &H1
     'Target
     Public Const TARGET_TEST As Byte = &H3
-    ''' <summary>
-    ''' modCommand writes the kind byte &amp;H1 and target &amp;H5 as literals, so changing these
-    ''' constants does not change its frames.
-    ''' </summary>
     Public Const TARGET_MAIN_CPU As Byte = &H5
     ' CMD for test CPU
     Public Const CMD_TEST_READ_MAIN_CPU_VERSION As Byte = &H0
@@ -56,9 +49,6 @@ Module modDefine
     Public Const CMD_TEST_WRITE_CPU_EEPROM_PAGE As Byte = &H4
     'CMD for main CPU
     Public Const CMD_MAIN_CPU_FLASH_SECTOR_ERASE As Byte = &H0
-    ''' <summary>
-    ''' modCommand uses matching literal command bytes 0, 1, 2, 5 and 6; keep them in step by hand.
-    ''' </summary>
     Public Const CMD_MAIN_CPU_FLASH_PAGE_WRITE As Byte = &H1
     Public Const CMD_MAIN_CPU_FLASH_PAGE_READ As Byte = &H2
     Public Const CMD_MAIN_CPU_FLASH_WORD_WRITE As Byte = &H3

@@ -97,7 +97,7 @@ Err:
                                     rcvSize = .Read(pRcvData, rcvTotalSize, GET_RCV_SIZE_APL - rcvTotalSize)
                                     rcvTotalSize = rcvTotalSize + rcvSize
                                     If (rcvTotalSize = GET_RCV_SIZE_APL) Then
-                                        readSize = pRcvData(5) * &H100 + pRcvData(6) + 2
+                                        readSize = pRcvData(5) * &H100 + pRcvData(6) + CHECK_SUM_SIZE
                                         If (GET_RCV_SIZE_APL + readSize > pRcvData.Length) Then
                                             GoTo Err
                                         End If
@@ -129,8 +129,8 @@ Err:
 
     ''' <summary>
     ''' The reply is not returned through pRcvData or pRcvSize: it arrives later in receivecallback,
-    ''' and the caller must wait for UdpRcvState to return to 0. Each call closes the previous
-    ''' UdpClient and replaces S with a new one.
+    ''' and the caller must wait for UdpRcvState to return to UDP_UNI_RCV_IDLE. Each call closes the
+    ''' previous UdpClient and replaces S with a new one.
     ''' </summary>
     Public Function UdpSendPacketUnicast_APL(ByVal sndData() As Byte, ByVal sndSize As Integer, _
     ByRef pRcvData() As Byte, ByRef pRcvSize As Integer) As Boolean
@@ -167,7 +167,7 @@ Err:
                     Call ClrTimUdpRcv()
                     ' Set before BeginReceive so this line cannot overwrite the callback's reset
                     ' to 0.
-                    UdpRcvState = 1
+                    UdpRcvState = UDP_UNI_PEND_RCV
                     ' Send bound the client to a local port; the reply must come back to that port
                     ' to be received.
                     .BeginReceive(New System.AsyncCallback(AddressOf receivecallback), S)
@@ -184,7 +184,8 @@ Err:
 
     ''' <summary>
     ''' Runs on a thread-pool thread, not the UI thread. EndReceive stores the sender into e.
-    ''' A failed receive leaves UdpRcvState at 1, so the waiter gives up at its timeout.
+    ''' A failed receive leaves UdpRcvState at UDP_UNI_PEND_RCV, so the waiter gives up at its
+    ''' timeout.
     ''' </summary>
     Private Sub receivecallback(ByVal AR As System.IAsyncResult)
         Dim rcvData() As Byte
@@ -200,13 +201,13 @@ Err:
             Exit Sub
         End Try
         destIPAddress = e.Address
-        UdpRcvSize = rcvData(5) * &H100 + rcvData(6) + 2 + 7
+        UdpRcvSize = rcvData(5) * &H100 + rcvData(6) + CHECK_SUM_SIZE + GET_RCV_SIZE_APL
         ' UdpRcvData must hold at least as many bytes as the datagram.
         For index = 0 To UBound(rcvData)
             UdpRcvData(index) = rcvData(index)
         Next
         ' Cleared last, after the copy, so a poller that sees 0 finds the data complete.
-        UdpRcvState = 0
+        UdpRcvState = UDP_UNI_RCV_IDLE
  
     End Sub
 

@@ -21,7 +21,7 @@ ERR_SUB:
     End Function
 
     ''' <summary>
-    ''' Only type 0 maps to the bundled main CPU image. Any other type returns False and leaves
+    ''' Only TYPE_MAIN_CPU maps to the bundled main CPU image. Any other type returns False and leaves
     ''' pStrResource as it was.
     ''' </summary>
     Public Function ReadResource(ByVal type As Integer, _
@@ -36,7 +36,7 @@ ERR_SUB:
         On Error GoTo ERR_SUB
 
         Select Case type
-            Case 0
+            Case TYPE_MAIN_CPU
                 tmpResource = My.Resources.Resource1.BC_DWX1_CPU_V1_10_200909A
                 bApl = True
             Case Else

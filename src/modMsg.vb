@@ -16,12 +16,12 @@ Module modMsg
 
         Select Case intMsg
 
-            Case 0
+            Case MSG_GUI_VERSION
                 strTmpMsg = "GALDALIA-DWX1 Version 1.10 Updater"
                 style = MsgBoxStyle.OkOnly
 
-            Case 5
-                ' Code 5 reads MainCpuVersion and MainCpuDetailVersion, so they must be filled
+            Case MSG_APL_VERSION
+                ' This message reads MainCpuVersion and MainCpuDetailVersion, so they must be filled
                 ' first, as Tl_Apl_Version_Job does.
                 strTmpMsg = strTmpMsg & "Version:  " & MainCpuVersion
                 strTmpMsg = strTmpMsg & vbCrLf & vbCrLf
@@ -29,32 +29,31 @@ Module modMsg
                 strTmpMsg = strTmpMsg & vbCrLf & vbCrLf
                 style = MsgBoxStyle.OkOnly
 
-            Case 1
+            Case MSG_COMPLETE
                 strTmpMsg = "Firmware of GALDALIA-DWX1 was updated to 1.10. "
                 strTmpMsg = strTmpMsg & vbCrLf & "Please confirm a version of GALDALIA-DWX1 from Apl Version of the Version menu."
                 style = MsgBoxStyle.Information
 
-            ' Codes 128, 140 and 141 are the tmpRet values set by the jobs in modToolStrip.
-            Case 128
+            Case MSG_ERR_IPADDRESS
                 strTmpMsg = "Please confirm GALDALIA-DWX1 which you input."
                 style = MsgBoxStyle.Critical
 
-            Case 140
+            Case MSG_ERR_TARGET
                 strTmpMsg = "Please identify connection between GALDALIA-DWX1 and PC."
                 strTmpMsg = strTmpMsg & vbCrLf & "Or please confirm whether IP address of GALDALIA-DWX1 accords with IP address which you input."
                 strTmpMsg = strTmpMsg & vbCrLf & "Or after rebooting GALDALIA-DWX1, please update it again."
                 style = MsgBoxStyle.Critical
 
-            Case 141
+            Case MSG_ERR_UPDATE
                 strTmpMsg = "An error occurred during update. After rebooting GALDALIA-DWX1, please update it again."
                 style = MsgBoxStyle.Critical
 
-            Case 142
+            Case MSG_ERR_BOOT
                 strTmpMsg = "GALDALIA-DWX1 may work in Boot Mode. "
                 strTmpMsg = strTmpMsg & vbCrLf & "Please try it again after update was completed."
                 style = MsgBoxStyle.Critical
 
-            Case 10
+            Case MSG_GUI_DETAIL_VERSION
                 strTmpMsg = "GALDALIA-DWX1 Version 1.10 Updater" & vbCrLf & vbCrLf
                 strTmpMsg = strTmpMsg & "GUI Version: 1.00" & vbCrLf & vbCrLf
                 strTmpMsg = strTmpMsg & "Date: 200909A"

@@ -15,15 +15,15 @@ Module modProgressBar
         FrmMain.PrgBarUpdate.Value = val
     End Sub
     ''' <summary>
-    ''' 1 is Blocks, 2 is Continuous and 3 is Marquee. Any other value leaves the style as it is.
+    ''' Any other value leaves the style as it is.
     ''' </summary>
     Public Sub ControlBarStyleProgressBar(ByVal style As Integer)
         Select Case style
-            Case 1
+            Case STYLE_BLOCKS
                 FrmMain.PrgBarUpdate.Style = ProgressBarStyle.Blocks
-            Case 2
+            Case STYLE_CONTINUOUTS
                 FrmMain.PrgBarUpdate.Style = ProgressBarStyle.Continuous
-            Case 3
+            Case STYLE_MARQUEE
                 FrmMain.PrgBarUpdate.Style = ProgressBarStyle.Marquee
         End Select
     End Sub

@@ -12,7 +12,7 @@ Module modToolStrip
 
     Public Sub Tl_Gui_Version_Job()
         'GUI Version --> SubMsgのみ
-        modMsg.SubMsg(0)
+        modMsg.SubMsg(MSG_GUI_VERSION)
     End Sub
 
     ''' <summary>
@@ -51,35 +51,35 @@ Module modToolStrip
         ' Code 128 reports a malformed or out-of-range address before any traffic is sent.
         If CheckIPAddress(FrmMain.MaskedTxtIp.Text) = False Then
             '入力データエラー
-            tmpRet = 128
+            tmpRet = MSG_ERR_IPADDRESS
             GoTo ERR_SUB
         End If
         'UDPコネクション確立
         '(UDP)接続要求
-        If CmdUdpConnectionRequest(1, pDataIp) = False Then
+        If CmdUdpConnectionRequest(PACKET_WRITE, pDataIp) = False Then
             '通信エラー:CmdUdpConnectionRequest
-            tmpRet = 140
+            tmpRet = MSG_ERR_TARGET
             GoTo ERR_SUB
         End If
         'UDP ACKを受信→TCP接続要求
         If ConnectTarget_APL() = False Then
             '通信エラー:ConnectTarget_APL
-            tmpRet = 140
+            tmpRet = MSG_ERR_TARGET
             GoTo ERR_SUB
         End If
         'TCPコネクション確立
         'MAIN CPU システムバージョン読み出し
-        If CmdTcpSystemVersion(0, pDateSysVer) = False Then
+        If CmdTcpSystemVersion(PACKET_READ, pDateSysVer) = False Then
             '通信エラー:CmdTcpSystemVersion
-            tmpRet = 140
+            tmpRet = MSG_ERR_TARGET
             DisconnectTarget_APL()
             GoTo ERR_SUB
         End If
 
         'MAIN CPU 日付コード読み出し
-        If CmdTcpMainCpuDetailVersion(0, pDateMainCpuDetailVer) = False Then
+        If CmdTcpMainCpuDetailVersion(PACKET_READ, pDateMainCpuDetailVer) = False Then
             '通信エラー:CmdTcpMainCpuDetailVersion
-            tmpRet = 140
+            tmpRet = MSG_ERR_TARGET
             DisconnectTarget_APL()
             GoTo ERR_SUB
         End If
@@ -89,7 +89,7 @@ Module modToolStrip
 
         If DisconnectTarget_APL() = False Then
             '通信エラー:DisconnectTarget_APL
-            tmpRet = 140
+            tmpRet = MSG_ERR_TARGET
             GoTo ERR_SUB
         End If
 
@@ -113,7 +113,7 @@ Module modToolStrip
         '--(Vers.1.01)-- Start -----------------------.
         ControlEnabledToolStripMenu(True, True)
         '--(Vers.1.01)-- End -------------------------.
-        modMsg.SubMsg(5)
+        modMsg.SubMsg(MSG_APL_VERSION)
         Exit Sub
 
 ' Every failure path comes here, so the form is never left locked.
@@ -135,8 +135,8 @@ ERR_SUB:
 
         On Error GoTo ERR_SUB
 
-        If RebootJob(0) = False Then
-            tmpRet = 141
+        If RebootJob(FORM_TYPE_MAIN) = False Then
+            tmpRet = MSG_ERR_UPDATE
             GoTo ERR_SUB
         End If
 

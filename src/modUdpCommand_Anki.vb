@@ -11,8 +11,8 @@ Module modUdpCommand_Anki
     Public UdpRcvSize As Integer
     Public UdpRcvData(1280) As Byte
     Public UdpRcvState As Integer    'UDP受信状態
-    Public Const UDP_UNI_RCV_IDLE = 0 'ユニキャスト受信待ち
-    Public Const UDP_UNI_PEND_RCV = 1 'ユニキャスト受信完了
+    Public Const UDP_UNI_RCV_IDLE = 0 'ユニキャスト受信完了
+    Public Const UDP_UNI_PEND_RCV = 1 'ユニキャスト受信待ち
 
     Private Function incSeqNo_Anki(ByVal seq As Integer) As Integer
         If seq = 255 Then
@@ -43,22 +43,21 @@ Module modUdpCommand_Anki
         ' the send.
         cmdLen = UBound(cmdDetail)
 
-        cmdDetail(0) = &H8
+        cmdDetail(0) = PACKET_KIND_BC_DWX1_GUI
         cmdDetail(1) = seqNo
         'ADR : CPU No（上位4bit）、Route No（下位4bit）→0固定
-        cmdDetail(2) = &H0
-        'CMND 
+        cmdDetail(2) = PACKET_CH
         cmdDetail(3) = rw
-        'LEN
-        cmdDetail(4) = cmdSize
+        'CMND 
+        cmdDetail(4) = CMD_CONNECTION_REQUEST
         ' (10 - 9) = 1, so bytes 5 and 6 carry 0 and 1 as the high and low bytes.
-        cmdDetail(5) = (cmdLen - 9) \ 256
-        cmdDetail(6) = (cmdLen - 9) Mod 256
+        cmdDetail(5) = (cmdLen - 9) \ BYTE_256
+        cmdDetail(6) = (cmdLen - 9) Mod BYTE_256
         'SID : 255を固定で送る
-        cmdDetail(7) = &HFF
+        cmdDetail(7) = DATA_DUMMY
         'これにしとけば見分けつく
-        cmdDetail(8) = &HAA
-        cmdDetail(9) = &HAA
+        cmdDetail(8) = CHECK_SUM_DUMMY
+        cmdDetail(9) = CHECK_SUM_DUMMY
 
         If UdpSendPacketUnicast_APL(cmdDetail, cmdLen, rcvData, rcvSize) Then
 

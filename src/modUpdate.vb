@@ -16,7 +16,7 @@ Module modUpdate
         Dim cnt As Integer
         tReadData = Nothing
         'apl読み出し
-        If ReadResource(0, strMcuData) <> True Then
+        If ReadResource(TYPE_MAIN_CPU, strMcuData) <> True Then
             GoTo ERR_SUB
         End If
 
@@ -24,7 +24,7 @@ Module modUpdate
         ReDim tWriteData(0)
         ' The first page buffer must exist before parsing, because each new page is sized from the
         ' last page's upper bound, 1023.
-        ReDim tWriteData(0).data(1023)
+        ReDim tWriteData(0).data(MAIN_CPU_PAGE_SIZE - 1)
 
         If makeMainCpuData_Hex(strMcuData, tWriteData) <> True Then
             GoTo ERR_SUB
@@ -35,7 +35,7 @@ Module modUpdate
         ReDim tReadData(UBound(tWriteData))
 
         For cnt = 0 To UBound(tReadData)
-            ReDim tReadData(cnt).data(1023)
+            ReDim tReadData(cnt).data(MAIN_CPU_PAGE_SIZE - 1)
             tReadData(cnt).address = tWriteData(cnt).address
         Next
 
@@ -60,7 +60,7 @@ Module modUpdate
         End If
 
         'ベリファイ
-        If verifyData(0, tWriteData, tReadData) = False Then
+        If verifyData(TYPE_MAIN_CPU, tWriteData, tReadData) = False Then
             GoTo ERR_SUB
         End If
         Update_MainCPU = True
@@ -90,8 +90,6 @@ ERR_SUB:
         Dim writeSize As Integer
         Dim maxWritable As Integer
 
-        Const StartAddr As Integer = &H20000
-
         Dim cnt As Integer
         Dim bytCnt As Integer
         Dim wordCnt As Integer
@@ -106,7 +104,7 @@ ERR_SUB:
         On Error GoTo ERR_SUB
 
         'HEX--EXE情報からデータ作成
-        ReDim data(1023)
+        ReDim data(MAIN_CPU_PAGE_SIZE - 1)
         ' Bytes of the first page that no record fills keep the erased value, as on later pages.
         For k = 0 To UBound(data)
             data(k) = &HFFS
@@ -114,7 +112,7 @@ ERR_SUB:
 
         maxWritable = UBound(ptData(ptData.Length - 1).data)
 
-        ptData(0).size = 1024
+        ptData(0).size = MAIN_CPU_PAGE_SIZE
         For i = 0 To strFile.Length - 1
             strTmp = strFile(i)
             ' In ":LLAAAATT...", the length is at characters 2-3, the address at 4-7 and the
@@ -131,19 +129,19 @@ ERR_SUB:
                     startShiftAddr = CInt("&H" & Mid(strTmp, 2, 2))
                     addrOffset = CInt("&H" & Mid(strTmp, 4, 4))
 
-                    If addrSegment * &H10000 + addrOffset >= StartAddr And _
-                       addrSegment * &H10000 + addrOffset <= &HFFFFF Then
+                    If addrSegment * &H10000 + addrOffset >= APL_START_ADDRESS_BC_DWX1 And _
+                       addrSegment * &H10000 + addrOffset <= APL_END_ADDRESS_BC_DWX1 Then
                         ' The page position is the low 10 bits of the record offset, e.g. 0x1234
                         ' gives 0x234.
-                        writePostion = CInt("&H" & Mid(strTmp, 4, 4)) And (&H400 - 1)
+                        writePostion = CInt("&H" & Mid(strTmp, 4, 4)) And (MAIN_CPU_PAGE_SIZE - 1)
                         For wordCnt = 0 To startShiftAddr - 1
                             ' Data bytes start at character 10, two hex characters each.
                             data(writePostion) = CInt("&H" & Mid(strTmp, 10 + wordCnt * 2, 2))
 
                             writePostion = writePostion + 1
-                            If writePostion = 1024 Then
+                            If writePostion = MAIN_CPU_PAGE_SIZE Then
                                 ' 書き込みアドレス
-                                j = (addrSegment * &H10000 + addrOffset) - (1024 - 1)
+                                j = (addrSegment * &H10000 + addrOffset) - (MAIN_CPU_PAGE_SIZE - 1)
                                 'データ書き込み
                                 ptData(ptData.Length - 1).address = j
                                 For k = 0 To UBound(data)
@@ -156,7 +154,7 @@ ERR_SUB:
                                 ReDim Preserve ptData(ptData.Length)
                                 ReDim Preserve ptData(ptData.Length - 1).data(maxWritable)
 
-                                ptData(ptData.Length - 1).size = 1024
+                                ptData(ptData.Length - 1).size = MAIN_CPU_PAGE_SIZE
                                 writePostion = 0
                             End If
                             addrOffset = addrOffset + 1
@@ -195,12 +193,12 @@ ERR_SUB:
 
         On Error GoTo ERR_SUB
 
-        sectorNum_fst = 32
-        sectorNum_lst = 255
+        sectorNum_fst = START_SECTOR_AREA
+        sectorNum_lst = END_SECTOR_AREA
 
         SetProgressBarValue(0)
-        ControlBarStyleProgressBar(1)
-        PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Erasing old data ...")
+        ControlBarStyleProgressBar(STYLE_BLOCKS)
+        PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_ERASE)
 
         For sectorNum = sectorNum_fst To sectorNum_lst
             My.Application.DoEvents()
@@ -232,8 +230,8 @@ ERR_SUB:
 
         On Error GoTo ERR_SUB
         SetProgressBarValue(0)
-        ControlBarStyleProgressBar(1)
-        PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Writing update data ...")
+        ControlBarStyleProgressBar(STYLE_BLOCKS)
+        PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_WRITE)
 
         For cnt = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -261,8 +259,8 @@ ERR_SUB:
 
         Dim cnt As Integer
         SetProgressBarValue(0)
-        ControlBarStyleProgressBar(1)
-        PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Reading update data ...")
+        ControlBarStyleProgressBar(STYLE_BLOCKS)
+        PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_READ)
 
         For cnt = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -293,15 +291,15 @@ ERR_SUB:
 
         On Error GoTo ERR_SUB
 
-        ' Only type 0 is handled. Any other type returns False.
+        ' Only TYPE_MAIN_CPU is handled. Any other type returns False.
         Select Case type
 
-            Case 0
-                strMsg = "MAIN CPU Update :"
+            Case TYPE_MAIN_CPU
+                strMsg = UPDATE_MSG_TYPE_MAIN_CPU
 
                 SetProgressBarValue(0)
-                ControlBarStyleProgressBar(1)
-                PutProgressBarMsg(strMsg & vbCrLf & "Verifying update data ...")
+                ControlBarStyleProgressBar(STYLE_BLOCKS)
+                PutProgressBarMsg(strMsg & vbCrLf & UPDATE_MSG_VERIFY)
 
                 For cntPage = 0 To UBound(tWriteData)
                     My.Application.DoEvents()
