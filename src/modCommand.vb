@@ -34,13 +34,13 @@ Module modCommand
 
         sndData(0) = PACKET_KIND
         sndData(1) = seqNo
-        sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
-        sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = TARGET_MAIN_CPU
-        sndData((0 + 5)) = CMD_MAIN_CPU_FLASH_SECTOR_ERASE
-        sndData((0 + 6)) = sectorArea
+        sndData(2) = CByte((sndSize - 4) \ &H100)
+        sndData(3) = CByte((sndSize - 4) Mod &H100)
+        sndData(4) = TARGET_MAIN_CPU
+        sndData(5) = CMD_MAIN_CPU_FLASH_SECTOR_ERASE
+        sndData(6) = sectorArea
 
-        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
+        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData(6) = CMD_ACK) Then
             ' The sequence advances only on ACK; after a failure the next command reuses the same
             ' number.
             seqNo = incSeqNo(seqNo)
@@ -68,25 +68,25 @@ Err:
 
         sndData(0) = PACKET_KIND
         sndData(1) = seqNo
-        sndData((0 + 2)) = CByte(((data_size - 4) \ &H100))
-        sndData((0 + 3)) = CByte(((data_size - 4) Mod &H100))
-        sndData((0 + 4)) = TARGET_MAIN_CPU
-        sndData((0 + 5)) = CMD_MAIN_CPU_FLASH_PAGE_WRITE
+        sndData(2) = CByte((data_size - 4) \ &H100)
+        sndData(3) = CByte((data_size - 4) Mod &H100)
+        sndData(4) = TARGET_MAIN_CPU
+        sndData(5) = CMD_MAIN_CPU_FLASH_PAGE_WRITE
         ' Address goes out big-endian in 4 bytes: &H20000 becomes 00 02 00 00. An address of
         ' &H100000000 or more overflows CByte and the call returns False.
-        sndData((0 + 6)) = CByte((page_addr \ &H1000000))
+        sndData(6) = CByte(page_addr \ &H1000000)
         page_addr = (page_addr Mod &H1000000)
-        sndData((0 + 7)) = CByte((page_addr \ &H10000))
+        sndData(7) = CByte(page_addr \ &H10000)
         page_addr = (page_addr Mod &H10000)
-        sndData((0 + 8)) = CByte((page_addr \ &H100))
-        sndData((0 + 9)) = CByte((page_addr Mod &H100))
+        sndData(8) = CByte(page_addr \ &H100)
+        sndData(9) = CByte(page_addr Mod &H100)
 
         ' tWriteData.data must hold at least size bytes.
         For i = 0 To tWriteData.size - 1
-            sndData(10 + i) = (tWriteData.data(i))
+            sndData(10 + i) = tWriteData.data(i)
         Next
 
-        If (SendEthernetPacket(sndData, data_size, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
+        If (SendEthernetPacket(sndData, data_size, rcvData, rcvSize) <> False) AndAlso (rcvData(6) = CMD_ACK) Then
             seqNo = incSeqNo(seqNo)
             Return True
         End If
@@ -108,22 +108,22 @@ Err:
 
         sndData(0) = PACKET_KIND
         sndData(1) = seqNo
-        sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
-        sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = TARGET_MAIN_CPU
-        sndData((0 + 5)) = CMD_MAIN_CPU_FLASH_PAGE_READ
-        sndData((0 + 6)) = CByte((page_addr \ &H1000000))
+        sndData(2) = CByte((sndSize - 4) \ &H100)
+        sndData(3) = CByte((sndSize - 4) Mod &H100)
+        sndData(4) = TARGET_MAIN_CPU
+        sndData(5) = CMD_MAIN_CPU_FLASH_PAGE_READ
+        sndData(6) = CByte(page_addr \ &H1000000)
         page_addr = (page_addr Mod &H1000000)
-        sndData((0 + 7)) = CByte((page_addr \ &H10000))
+        sndData(7) = CByte(page_addr \ &H10000)
         page_addr = (page_addr Mod &H10000)
-        sndData((0 + 8)) = CByte((page_addr \ &H100))
-        sndData((0 + 9)) = CByte((page_addr Mod &H100))
+        sndData(8) = CByte(page_addr \ &H100)
+        sndData(9) = CByte(page_addr Mod &H100)
 
-        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
+        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData(6) = CMD_ACK) Then
             'データチェックサムを避けて、読み出しデータを取得
             ptReadeData.size = rcvSize - 7
             For i = 0 To ptReadeData.size - 1
-                ptReadeData.data(i) = (rcvData(7 + i))
+                ptReadeData.data(i) = rcvData(7 + i)
             Next
             seqNo = incSeqNo(seqNo)
             Return True
@@ -147,12 +147,12 @@ Err:
 
         sndData(0) = PACKET_KIND
         sndData(1) = seqNo
-        sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
-        sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = TARGET_MAIN_CPU
-        sndData((0 + 5)) = CMD_MAIN_CPU_REBOOT_REQUEST
+        sndData(2) = CByte((sndSize - 4) \ &H100)
+        sndData(3) = CByte((sndSize - 4) Mod &H100)
+        sndData(4) = TARGET_MAIN_CPU
+        sndData(5) = CMD_MAIN_CPU_REBOOT_REQUEST
 
-        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
+        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData(6) = CMD_ACK) Then
             seqNo = incSeqNo(seqNo)
             Return True
         End If
@@ -171,12 +171,12 @@ Err:
 
         sndData(0) = PACKET_KIND
         sndData(1) = seqNo
-        sndData((0 + 2)) = CByte(((sndSize - 4) \ &H100))
-        sndData((0 + 3)) = CByte(((sndSize - 4) Mod &H100))
-        sndData((0 + 4)) = TARGET_MAIN_CPU
-        sndData((0 + 5)) = CMD_MAIN_CPU_ENTER_SELF_PROGRAM
+        sndData(2) = CByte((sndSize - 4) \ &H100)
+        sndData(3) = CByte((sndSize - 4) Mod &H100)
+        sndData(4) = TARGET_MAIN_CPU
+        sndData(5) = CMD_MAIN_CPU_ENTER_SELF_PROGRAM
 
-        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData((0 + 6)) = CMD_ACK) Then
+        If (SendEthernetPacket(sndData, sndSize, rcvData, rcvSize) <> False) AndAlso (rcvData(6) = CMD_ACK) Then
             seqNo = incSeqNo(seqNo)
             Return True
         End If

@@ -93,7 +93,7 @@ Module modTcpCommand_Anki
                             ' pData must be allocated by the caller; its full length is copied
                             ' from byte 7 whatever the reply length.
                             For index = 0 To UBound(pData)
-                                pData(index) = rcvData((1 + 6 + index))
+                                pData(index) = rcvData(7 + index)
                             Next
                     End Select
 
@@ -148,7 +148,7 @@ Err:
                     Select Case rw
                         Case PACKET_READ
                             For index = 0 To UBound(pData)
-                                pData(index) = rcvData((1 + 6 + index))
+                                pData(index) = rcvData(7 + index)
                             Next
                     End Select
 
