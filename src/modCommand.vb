@@ -25,7 +25,6 @@ Module modCommand
         Dim rcvData(1280) As Byte
         Dim sndSize As Integer
         Dim rcvSize As Integer
-        Dim index As Integer
 
         On Error GoTo Err
         ' UBound is one less than the array length, so indices 0-6 are sent: the 4-byte header
@@ -57,7 +56,7 @@ Err:
         Dim rcvSize As Integer
         Dim page_addr As Long
         Dim data_size As Integer
-        Dim index, i As Integer
+        Dim i As Integer
 
         On Error GoTo Err
         page_addr = tWriteData.address
@@ -100,7 +99,7 @@ Err:
         Dim rcvSize As Integer
         Dim page_addr As Long
         Dim sndSize As Integer
-        Dim index, i As Integer
+        Dim i As Integer
 
         On Error GoTo Err
         page_addr = ptReadeData.address

@@ -15,7 +15,6 @@ Module modEthernet
     ''' </summary>
     Public Function ConnectTarget() As Boolean
         Dim index As Integer
-        Dim rtnLen As Integer
         Dim port As Integer
         Dim destIPaddress As IPAddress
         Dim ping As New Ping
@@ -93,11 +92,9 @@ Err:
     ''' </summary>
     Public Function SendEthernetPacket(ByVal sndData() As Byte, ByVal sndSize As Integer, ByRef pRcvData() As Byte, ByRef pRcvSize As Integer) As Boolean
 
-        Dim rcvData(2048) As Byte
         Dim rcvSize, rcvTotalSize As Integer
         Dim readSize As Integer
         Dim state As Integer
-        Dim index As Integer
 
         state = 0
         rcvTotalSize = 0

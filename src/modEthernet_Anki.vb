@@ -70,7 +70,6 @@ Err:
         Dim rcvSize, rcvTotalSize As Integer
         Dim readSize As Integer
         Dim state As Integer
-        Dim index As Integer
 
         state = 0
         rcvTotalSize = 0
@@ -191,7 +190,6 @@ Err:
         Dim rcvData() As Byte
         Dim u As UdpClient = CType(AR.AsyncState, UDPState).u
         Dim e As IPEndPoint = CType(AR.AsyncState, UDPState).e
-        Dim destIPAddress As IPAddress
         Dim index As Integer
 
         Try
@@ -200,7 +198,6 @@ Err:
             ' For example a port-unreachable reply to the send, or the client closed by the next send.
             Exit Sub
         End Try
-        destIPAddress = e.Address
         UdpRcvSize = rcvData(5) * &H100 + rcvData(6) + CHECK_SUM_SIZE + GET_RCV_SIZE_APL
         ' UdpRcvData must hold at least as many bytes as the datagram.
         For index = 0 To UBound(rcvData)

@@ -65,17 +65,9 @@ ERR_SUB:
         Dim lCount As Integer
         Dim lInstr As Integer
 
-        Dim bMotor As Boolean
-        Dim bGui As Boolean
-        Dim bURes As Boolean
-
         lCount = 0
         lInstr = 0
         strFileName = ""
-
-        bMotor = False
-        bGui = False
-        bURes = False
 
         On Error GoTo ERR_SUB
 
@@ -118,7 +110,6 @@ ERR_SUB:
     End Sub
     Public Function TrimStrIp(ByVal strIP As String) As String
         Dim tmpstr As String
-        Dim CntStr As String
         Dim d1 As String
         Dim d2 As String
         Dim d3 As String
@@ -126,7 +117,6 @@ ERR_SUB:
 
         TrimStrIp = ""
         tmpstr = ""
-        CntStr = ""
 
         'マスクしているので、3桁ずつ取得
         d1 = Mid(strIP, 1, 3)
@@ -151,7 +141,6 @@ ERR_SUB:
     ''' </summary>
     Public Function ZeroFillStrIp(ByVal strIP As String) As String
         Dim tmpstr As String
-        Dim CntStr As String
 
         Dim d1 As String
         Dim d2 As String
@@ -160,7 +149,6 @@ ERR_SUB:
 
         ZeroFillStrIp = ""
         tmpstr = ""
-        CntStr = ""
 
         'マスクしているので、3桁ずつ取得
         d1 = Mid(strIP, 1, 3)
@@ -195,7 +183,6 @@ ERR_SUB:
 
     Public Sub InitForm()
         Dim strTmpMsg As String
-        Dim lCnt As Long
 
         strTmpMsg = TargetInfo.strTarget & " Updater(Version.1.10)"
         FrmMain.Text = strTmpMsg

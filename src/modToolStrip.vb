@@ -23,18 +23,14 @@ Module modToolStrip
     Public Sub Tl_Apl_Version_Job()
         'Apl Version --> Attach or Execute
         Dim pDataIp(3) As Byte
-        Dim tmpSize As Integer
         Dim tmpRet As Integer
 
         ' Only the first 4 bytes of the version buffer and the first 8 of the date code buffer
         ' become text below.
         Dim pDateSysVer(8) As Byte
         Dim pDateMainCpuDetailVer(9) As Byte
-        Dim ret As E_CMD_RET
 
         Dim btCnt As Integer
-        Dim cnt As Integer
-        ret = E_CMD_RET.E_NG
 
         On Error GoTo ERR_SUB
 

@@ -35,7 +35,6 @@ Module modUdpCommand_Anki
         ReDim cmdDetail(cmdSize - 1)
         Dim rcvData(1280) As Byte
         Dim rcvSize As Integer
-        Dim rcvErr As Integer
         On Error GoTo ERR_SUB
 
         Dim cmdLen As Integer

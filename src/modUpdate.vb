@@ -9,7 +9,6 @@ Module modUpdate
         Dim tWriteData() As modDefine.T_DATA = Nothing
         Dim tReadData() As modDefine.T_DATA = Nothing
 
-        Dim ret As Boolean
         'MAINCPU情報切出
         On Error GoTo ERR_SUB
 
@@ -87,19 +86,14 @@ ERR_SUB:
         Dim addrOffset As ULong
         Dim startShiftAddr As Integer
         Dim writePostion As Integer
-        Dim writeSize As Integer
         Dim maxWritable As Integer
 
-        Dim cnt As Integer
-        Dim bytCnt As Integer
         Dim wordCnt As Integer
 
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim l As Integer
         Dim m As Integer
-        Dim n As Integer
 
         On Error GoTo ERR_SUB
 
@@ -186,7 +180,6 @@ ERR_SUB:
     ''' </summary>
     Private Function eraseMainCpuAplArea() As Boolean
 
-        Dim ret As Boolean
         Dim sectorNum_fst As Byte
         Dim sectorNum_lst As Byte
         Dim sectorNum As Integer
@@ -221,10 +214,6 @@ ERR_SUB:
     End Function
 
     Private Function writeMainCpuAplArea(ByVal tWriteData() As modDefine.T_DATA) As Boolean
-        Dim ret As Boolean
-        Dim sectorNum_fst As Byte
-        Dim sectorNum_lst As Byte
-        Dim sectorNum As Integer
         Dim cnt As Integer
 
 
@@ -253,7 +242,6 @@ ERR_SUB:
     End Function
 
     Private Function readMainCpuAplArea(ByRef ptReadData() As modDefine.T_DATA) As Boolean
-        Dim ret As Boolean
 
         On Error GoTo ERR_SUB
 
