@@ -27,8 +27,8 @@ Module modToolStrip
 
         ' Only the first 4 bytes of the version buffer and the first 8 of the date code buffer
         ' become text below.
-        Dim pDateSysVer(8) As Byte
-        Dim pDateMainCpuDetailVer(9) As Byte
+        Dim pDataSysVer(8) As Byte
+        Dim pDataMainCpuDetailVer(9) As Byte
 
         Dim btCnt As Integer
 
@@ -65,7 +65,7 @@ Module modToolStrip
         End If
         'TCPコネクション確立
         'MAIN CPU システムバージョン読み出し
-        If CmdTcpSystemVersion(PACKET_READ, pDateSysVer) = False Then
+        If CmdTcpSystemVersion(PACKET_READ, pDataSysVer) = False Then
             '通信エラー:CmdTcpSystemVersion
             tmpRet = MSG_ERR_TARGET
             DisconnectTarget_APL()
@@ -73,7 +73,7 @@ Module modToolStrip
         End If
 
         'MAIN CPU 日付コード読み出し
-        If CmdTcpMainCpuDetailVersion(PACKET_READ, pDateMainCpuDetailVer) = False Then
+        If CmdTcpMainCpuDetailVersion(PACKET_READ, pDataMainCpuDetailVer) = False Then
             '通信エラー:CmdTcpMainCpuDetailVersion
             tmpRet = MSG_ERR_TARGET
             DisconnectTarget_APL()
@@ -95,13 +95,13 @@ Module modToolStrip
         MainCpuVersion = ""
         For btCnt = 0 To 3
             ' Each byte becomes one character through its character code.
-            MainCpuVersion = MainCpuVersion & Chr(pDateSysVer(btCnt))
+            MainCpuVersion = MainCpuVersion & Chr(pDataSysVer(btCnt))
         Next
 
         '日付コード
         MainCpuDetailVersion = ""
         For btCnt = 0 To 7
-            MainCpuDetailVersion = MainCpuDetailVersion & Chr(pDateMainCpuDetailVer(btCnt))
+            MainCpuDetailVersion = MainCpuDetailVersion & Chr(pDataMainCpuDetailVer(btCnt))
         Next
 
         modTextBox.ControlReadOnlyTextBox(False)

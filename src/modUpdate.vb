@@ -84,7 +84,7 @@ ERR_SUB:
         Dim strTmp As String
         Dim addrSegment As Integer
         Dim addrOffset As ULong
-        Dim startShiftAddr As Integer
+        Dim byteCount As Integer
         Dim writePostion As Integer
         Dim maxWritable As Integer
 
@@ -120,7 +120,7 @@ ERR_SUB:
                     writePostion = 0
                     addrOffset = 0
                 Case &H0S
-                    startShiftAddr = CInt("&H" & Mid(strTmp, 2, 2))
+                    byteCount = CInt("&H" & Mid(strTmp, 2, 2))
                     addrOffset = CInt("&H" & Mid(strTmp, 4, 4))
 
                     If addrSegment * &H10000 + addrOffset >= APL_START_ADDRESS_BC_DWX1 And _
@@ -128,7 +128,7 @@ ERR_SUB:
                         ' The page position is the low 10 bits of the record offset, e.g. 0x1234
                         ' gives 0x234.
                         writePostion = CInt("&H" & Mid(strTmp, 4, 4)) And (MAIN_CPU_PAGE_SIZE - 1)
-                        For wordCnt = 0 To startShiftAddr - 1
+                        For wordCnt = 0 To byteCount - 1
                             ' Data bytes start at character 10, two hex characters each.
                             data(writePostion) = CInt("&H" & Mid(strTmp, 10 + wordCnt * 2, 2))
 
